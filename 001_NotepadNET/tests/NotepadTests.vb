@@ -1,0 +1,137 @@
+Imports Notepad.NET
+
+Public Class NotepadTests
+    Implements IDisposable
+
+    ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+    ReadOnly Form As New frmNotepad
+
+    Public Sub New()
+        Directory.CreateDirectory(Folder)
+        Form.Show()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Form.Dispose()
+        Directory.Delete(Folder, True)
+    End Sub
+
+    ''' <summary>
+    ''' Runs the action while a timer answers the dialog it opens: a form other than the one under
+    ''' test with an AcceptButton, which is clicked for OK (a file dialog); else the button that is
+    ''' labelled with the answer (a MsgBox).
+    ''' </summary>
+    Private Sub Answering(answer As DialogResult, action As Action)
+        Dim t As New Timer With {.Interval = 500}
+        AddHandler t.Tick, Sub()
+                               For Each f As Form In Application.OpenForms
+                                   If f Is Form OrElse f.AcceptButton Is Nothing Then Continue For
+                                   t.Stop()
+                                   If answer = DialogResult.OK Then
+                                       f.AcceptButton.PerformClick()
+                                   Else
+                                       f.Controls.OfType(Of Button)().First(Function(b) b.Text = answer.ToString()).PerformClick()
+                                   End If
+                                   Return
+                               Next
+                           End Sub
+        t.Start()
+        action()
+        t.Dispose()
+    End Sub
+
+    Private Function OpenFrom(file As String, contents As String) As String
+        file = Path.Combine(Folder, file)
+        IO.File.WriteAllText(file, contents)
+        Form.OFD.FileName = file
+        Return file
+    End Function
+
+    Private Function SaveAsTo(file As String, text As String) As String
+        Form.rtbText.Text = text
+        file = Path.Combine(Folder, file)
+        Form.SFD.FileName = file
+        Answering(DialogResult.OK, AddressOf Form.mnusaveas.PerformClick)
+        Return file
+    End Function
+
+    <Fact>
+    Public Sub OpenLoadsPlainAndRichTextAndSaveWritesBack()
+        Dim txt = OpenFrom("a.txt", "{\b hej}")
+        Answering(DialogResult.OK, AddressOf Form.btnOpen.PerformClick)
+        Assert.Equal("{\b hej}", Form.rtbText.Text)
+
+        Dim rtf = OpenFrom("b.rtf", "{\rtf1\ansi {\b fet} text}")
+        Answering(DialogResult.OK, AddressOf Form.mnuOpen.PerformClick)
+        Assert.Equal("fet text", Form.rtbText.Text)
+        Form.rtbText.Select(0, 3)
+        Assert.True(Form.rtbText.SelectionFont.Bold)
+
+        Form.rtbText.AppendText(" mer")
+        Form.mnSave.PerformClick()
+        Assert.StartsWith("{\rtf", IO.File.ReadAllText(rtf))
+        Assert.Contains("mer", IO.File.ReadAllText(rtf))
+        Assert.Equal("{\b hej}", IO.File.ReadAllText(txt))
+    End Sub
+
+    <Fact>
+    Public Sub SaveAsChoosesFormatByExtensionAndSaveRemembersThePath()
+        Dim rtf = SaveAsTo("c.rtf", "rik")
+        Assert.StartsWith("{\rtf", IO.File.ReadAllText(rtf))
+
+        Dim txt = SaveAsTo("d.txt", "enkel")
+        Assert.Equal("enkel", IO.File.ReadAllText(txt).TrimEnd())
+
+        ' Save must not ask again: a dialog, if shown, would save to the other path.
+        Form.rtbText.Text = "andrad"
+        Form.SFD.FileName = Path.Combine(Folder, "other.txt")
+        Answering(DialogResult.OK, AddressOf Form.btnSave.PerformClick)
+        Assert.Equal("andrad", IO.File.ReadAllText(txt).TrimEnd())
+        Assert.False(IO.File.Exists(Form.SFD.FileName))
+    End Sub
+
+    <Fact>
+    Public Sub NewAsksOnlyWhenTextIsUnsaved()
+        SaveAsTo("e.txt", "sparad")
+        Answering(DialogResult.Cancel, AddressOf Form.mnuNew.PerformClick)
+        Assert.Equal("", Form.rtbText.Text)
+
+        Form.rtbText.Text = "osparad"
+        Answering(DialogResult.Cancel, AddressOf Form.mnuNew.PerformClick)
+        Assert.Equal("osparad", Form.rtbText.Text)
+
+        Answering(DialogResult.No, AddressOf Form.mnuNew.PerformClick)
+        Assert.Equal("", Form.rtbText.Text)
+    End Sub
+
+    <Fact>
+    Public Sub AboutMenuShowsFrmOmWithItsText()
+        Form.mnuOm.PerformClick()
+        Dim about = Application.OpenForms.OfType(Of frmOm)().Single()
+        Assert.StartsWith("Detta program är .NET versionen av Notepad.", about.lblOm.Text)
+        about.btnStang.PerformClick()
+        Assert.False(about.Visible)
+        about.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub ClockTicksAndTextBoxFollowsTheWindowSize()
+        Dim until = Date.Now.AddSeconds(1.5)
+        Do While Date.Now < until
+            Application.DoEvents()
+        Loop
+        Assert.True(IsDate(Form.statusKlocka.Text))
+
+        Form.Size = New Drawing.Size(500, 400)
+        Assert.Equal(Form.Width - 9, Form.rtbText.Width)
+        Assert.Equal(Form.Height - 100, Form.rtbText.Height)
+    End Sub
+
+    <Fact>
+    Public Sub SubMainStartsTheNotepad()
+        Using p = Process.Start("mono", """" & GetType(frmNotepad).Assembly.Location & """")
+            Assert.False(p.WaitForExit(3000))
+            p.Kill()
+        End Using
+    End Sub
+End Class
