@@ -14,7 +14,7 @@ using System.Windows.Shapes;
 using System.Windows.Shell;
 using System.Windows.Threading;
 using Notepad.NET.SDK;
-using Microsoft.Windows.Controls.Ribbon;
+using System.Windows.Controls.Ribbon;
 using System.Deployment.Application;
 
 namespace Notepad.NET
@@ -419,7 +419,7 @@ namespace Notepad.NET
                     // Look through for the plugin
                     foreach (dynamic plugin in PluginSystem.ImportExportPlugins)
                     {
-                        if (CurrentFile.EndsWith(plugin.FileExtension) && ((int)plugin.PluginType == (int)SDKPluginType.Exportonly || (int)plugin.PluginType == (int)SDKPluginType.ImportExport))
+                        if (CurrentFile.EndsWith(plugin.FileExtension) && ((int)plugin.PluginType == (int)FileImportExportPluginType.Export || (int)plugin.PluginType == (int)FileImportExportPluginType.Both))
                         {
                             plugin.Export(CurrentFile, richTextBox1);
                             return;
@@ -863,7 +863,7 @@ namespace Notepad.NET
               {
                   switch ((int)plugin.PluginType)
                   {
-                      case (int)SDKPluginType.Importonly:
+                      case (int)FileImportExportPluginType.Import:
                           RibbonApplicationMenuItem import = new RibbonApplicationMenuItem();
                           import.ImageSource = plugin.FileIcon;
                           import.Header = plugin.FileDescription + " (" + plugin.FileExtension + ")";
@@ -906,7 +906,7 @@ namespace Notepad.NET
                           };
                           ImportBtn.Items.Add(import);
                           break;
-                      case (int)SDKPluginType.Exportonly:
+                      case (int)FileImportExportPluginType.Export:
                           RibbonApplicationMenuItem export = new RibbonApplicationMenuItem();
                           export.ImageSource = plugin.FileIcon;
                           export.Header = plugin.FileDescription + " (" + plugin.FileExtension + ")";
@@ -938,7 +938,7 @@ namespace Notepad.NET
                           };
                           ExportBtn.Items.Add(export);
                           break;
-                      case (int)SDKPluginType.ImportExport:
+                      case (int)FileImportExportPluginType.Both:
                           // Its both!
                           RibbonApplicationMenuItem import2 = new RibbonApplicationMenuItem();
                           import2.ImageSource = plugin.FileIcon;
@@ -1062,7 +1062,7 @@ namespace Notepad.NET
                             // Lets try to find it in a plugin
                             foreach (dynamic plugin in PluginSystem.ImportExportPlugins)
                             {
-                                if (CurrentFile.EndsWith(plugin.FileExtension) && ((int)plugin.PluginType == (int)SDKPluginType.Importonly || (int)plugin.PluginType == (int)SDKPluginType.ImportExport))
+                                if (CurrentFile.EndsWith(plugin.FileExtension) && ((int)plugin.PluginType == (int)FileImportExportPluginType.Import || (int)plugin.PluginType == (int)FileImportExportPluginType.Both))
                                 {
                                     plugin.Import(CurrentFile, richTextBox1);
                                     this.Title = fi.Name + " - Notepad.NET";

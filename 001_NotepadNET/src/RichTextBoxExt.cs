@@ -308,6 +308,7 @@ namespace Notepad.NET
                     if(index == 0 && i == index)//if the start of the selection should be at 0
                     {
                         start = rtb.Document.ContentStart;
+                        if (length == 1) end = pos;//a one-position selection also ends here
                         continue;
                     }
                     else if (i == index - 1)//else if the starting pos is not 0 and we are AT the start of the selection
