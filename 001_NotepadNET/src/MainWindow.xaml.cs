@@ -1309,7 +1309,14 @@ namespace Notepad.NET
 
         void FullSpellcheckbtn_Click(object sender, RoutedEventArgs e)
         {
-            MessageBox.Show("Feature disabled in this build.");
+            Windows.SpellCheckDialog dialog = new Windows.SpellCheckDialog(ref richTextBox1);
+            // With no spelling error the dialog has said so and closed itself, which takes it out
+            // of the application's windows; a closed window cannot be shown.
+            if (Application.Current.Windows.OfType<Window>().Contains(dialog))
+            {
+                dialog.Owner = this;
+                dialog.ShowDialog();
+            }
         }
 
         void PBinUpBtn_Click(object sender, RoutedEventArgs e)
