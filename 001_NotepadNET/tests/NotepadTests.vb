@@ -92,7 +92,7 @@ Public Class NotepadTests
 
     <Fact>
     Public Sub NewAsksOnlyWhenTextIsUnsaved()
-        SaveAsTo("e.txt", "sparad")
+        Dim file = SaveAsTo("e.txt", "sparad")
         Answering(DialogResult.Cancel, AddressOf Form.mnuNew.PerformClick)
         Assert.Equal("", Form.rtbText.Text)
 
@@ -100,8 +100,15 @@ Public Class NotepadTests
         Answering(DialogResult.Cancel, AddressOf Form.mnuNew.PerformClick)
         Assert.Equal("osparad", Form.rtbText.Text)
 
+        ' Yes saves to the remembered path before clearing; No only clears.
+        Answering(DialogResult.Yes, AddressOf Form.mnuNew.PerformClick)
+        Assert.Equal("", Form.rtbText.Text)
+        Assert.Equal("osparad", IO.File.ReadAllText(file).TrimEnd())
+
+        Form.rtbText.Text = "kastad"
         Answering(DialogResult.No, AddressOf Form.mnuNew.PerformClick)
         Assert.Equal("", Form.rtbText.Text)
+        Assert.Equal("osparad", IO.File.ReadAllText(file).TrimEnd())
     End Sub
 
     <Fact>
