@@ -1,5 +1,3 @@
-Imports Notepad.NET
-
 Public Class NotepadTests
     Implements IDisposable
 
