@@ -38,10 +38,11 @@ Public Class NotepadTests
         t.Dispose()
     End Sub
 
-    Private Function OpenFrom(file As String, contents As String) As String
+    Private Function OpenFrom(file As String, contents As String, click As Action) As String
         file = Path.Combine(Folder, file)
         IO.File.WriteAllText(file, contents)
         Form.OFD.FileName = file
+        Answering(DialogResult.OK, click)
         Return file
     End Function
 
@@ -55,12 +56,10 @@ Public Class NotepadTests
 
     <Fact>
     Public Sub OpenLoadsPlainAndRichTextAndSaveWritesBack()
-        Dim txt = OpenFrom("a.txt", "{\b hej}")
-        Answering(DialogResult.OK, AddressOf Form.btnOpen.PerformClick)
+        Dim txt = OpenFrom("a.txt", "{\b hej}", AddressOf Form.btnOpen.PerformClick)
         Assert.Equal("{\b hej}", Form.rtbText.Text)
 
-        Dim rtf = OpenFrom("b.rtf", "{\rtf1\ansi {\b fet} text}")
-        Answering(DialogResult.OK, AddressOf Form.mnuOpen.PerformClick)
+        Dim rtf = OpenFrom("b.rtf", "{\rtf1\ansi {\b fet} text}", AddressOf Form.mnuOpen.PerformClick)
         Assert.Equal("fet text", Form.rtbText.Text)
         Form.rtbText.Select(0, 3)
         Assert.True(Form.rtbText.SelectionFont.Bold)
