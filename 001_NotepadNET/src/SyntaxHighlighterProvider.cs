@@ -30,8 +30,8 @@ namespace Notepad.NET
     }
 
     /// <summary>
-    /// Colours one zero-based line of a RichTextBox: keywords blue, and a line comment green from
-    /// its marker to the end of the line.
+    /// Colours one zero-based line of a RichTextBox: black, then keywords blue, and a line comment
+    /// green from its marker to the end of the line.
     /// </summary>
     public class SyntaxHighlighter
     {
@@ -49,7 +49,11 @@ namespace Notepad.NET
             string text = rtb.GetLineText(line);
             if (text == null) return;
 
+            // The line goes back to black first, so text that is no longer a keyword or a comment
+            // loses its colour.
             int lineIndex = rtb.GetLineIndex(line);
+            int length = text.TrimEnd('\r').Length;
+            if (length > 0) rtb.SelectText(lineIndex, length).ApplyPropertyValue(TextElement.ForegroundProperty, Brushes.Black);
             foreach (Match match in keywords.Matches(text))
             {
                 rtb.SelectText(lineIndex + match.Index, match.Length).ApplyPropertyValue(TextElement.ForegroundProperty, Brushes.Blue);

@@ -54,10 +54,10 @@ namespace Notepad.NET.Windows
             richTextBox1.Document.Blocks.Add(new Paragraph(new Run(new TextRange(tp.Paragraph.ContentStart, tp.Paragraph.ContentEnd).Text)));
 
             // The misspelt word is the regular-expression pattern, matched from the error's own
-            // offset in the paragraph. The match's index and length then select the text to mark
-            // in bold red.
+            // offset in the paragraph, counted like the preview's text with each line break once.
+            // The match's index and length then select the text to mark in bold red.
             TextRange word = rtb.GetSpellingErrorRange(tp);
-            int offset = new TextRange(tp.Paragraph.ContentStart, word.Start).Text.Length;
+            int offset = new TextRange(tp.Paragraph.ContentStart, word.Start).Text.Replace("\r\n", "\n").Length;
             Match match = new Regex(Regex.Escape(word.Text)).Match(richTextBox1.GetText().Replace("\r\n", "\n"), offset);
 
             var tr = richTextBox1.SelectText(match.Index, match.Length);

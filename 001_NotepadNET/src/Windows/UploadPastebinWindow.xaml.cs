@@ -29,7 +29,6 @@ namespace Notepad.NET.Windows
             fields["api_dev_key"] = ConfigurationManager.AppSettings["PastebinDevKey"];
             fields["api_option"] = "paste";
             fields["api_paste_code"] = rtb.GetText();
-            fields["api_paste_name"] = textBox1.Text;
 
             button1.IsEnabled = false;
             textBox2.Text = "Uploading...";
