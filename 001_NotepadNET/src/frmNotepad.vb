@@ -18,8 +18,8 @@ Public Class frmNotepad
 #End Region
 
     ''' <summary>
-    ''' True once Open or SaveAs has stored a path in OpenFilesPath. Save then writes there without
-    ''' asking.
+    ''' True once Open or SaveAs has stored a path in OpenFilesPath, until New clears the text. Save
+    ''' then writes there without asking.
     ''' </summary>
     Dim OpenFileHasAPath As Boolean
     Dim OpenFilesPath As String
@@ -81,20 +81,25 @@ Public Class frmNotepad
                     End If
                 End If
 
-                rtbText.Text = ""
+                ' A cancelled Save As leaves the text unsaved, and then it is kept.
+                If TextIsChanged = False Then
+                    rtbText.Text = ""
+                    OpenFileHasAPath = False
+                End If
             ElseIf Ja = 7 Then
                 rtbText.Text = ""
+                OpenFileHasAPath = False
             ElseIf Ja = 2 Then
             End If
         Else
             rtbText.Text = ""
+            OpenFileHasAPath = False
         End If
     End Function
 
     Public Function SaveAs()
-        SFD.ShowDialog()
         Dim FilSom As String
-        If SFD.FileName = "" Then
+        If SFD.ShowDialog() <> DialogResult.OK OrElse SFD.FileName = "" Then
         Else
             Dim sp As Object
             sp = Split(SFD.FileName, ".")
@@ -116,9 +121,8 @@ Public Class frmNotepad
     End Function
 
     Public Function Open()
-        OFD.ShowDialog()
         Dim FilSom As String
-        If OFD.FileName = "" Then
+        If OFD.ShowDialog() <> DialogResult.OK OrElse OFD.FileName = "" Then
         Else
             Dim sp As Object
             sp = Split(OFD.FileName, ".")

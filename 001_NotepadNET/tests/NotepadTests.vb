@@ -15,16 +15,19 @@ Public Class NotepadTests
     End Sub
 
     ''' <summary>
-    ''' Runs the action while a timer answers the dialog it opens: a form other than the one under
-    ''' test with an AcceptButton, which is clicked for OK (a file dialog); else the button that is
-    ''' labelled with the answer (a MsgBox).
+    ''' Runs the action while a timer answers each dialog it opens, in turn: a form other than the
+    ''' one under test with an AcceptButton, which is clicked for OK (a file dialog); else the button
+    ''' that is labelled with the answer (a MsgBox, or Cancel on a file dialog).
     ''' </summary>
-    Private Sub Answering(answer As DialogResult, action As Action)
+    Private Sub Answering(action As Action, ParamArray answers As DialogResult())
+        Dim answered As New List(Of Form)
         Dim t As New Timer With {.Interval = 500}
         AddHandler t.Tick, Sub()
                                For Each f As Form In Application.OpenForms
-                                   If f Is Form OrElse f.AcceptButton Is Nothing Then Continue For
-                                   t.Stop()
+                                   If f Is Form OrElse f.AcceptButton Is Nothing OrElse answered.Contains(f) Then Continue For
+                                   answered.Add(f)
+                                   If answered.Count = answers.Length Then t.Stop()
+                                   Dim answer = answers(answered.Count - 1)
                                    If answer = DialogResult.OK Then
                                        f.AcceptButton.PerformClick()
                                    Else
@@ -42,7 +45,7 @@ Public Class NotepadTests
         file = Path.Combine(Folder, file)
         IO.File.WriteAllText(file, contents)
         Form.OFD.FileName = file
-        Answering(DialogResult.OK, click)
+        Answering(click, DialogResult.OK)
         Return file
     End Function
 
@@ -50,7 +53,7 @@ Public Class NotepadTests
         Form.rtbText.Text = text
         file = Path.Combine(Folder, file)
         Form.SFD.FileName = file
-        Answering(DialogResult.OK, AddressOf Form.mnusaveas.PerformClick)
+        Answering(AddressOf Form.mnusaveas.PerformClick, DialogResult.OK)
         Return file
     End Function
 
@@ -69,6 +72,11 @@ Public Class NotepadTests
         Assert.StartsWith("{\rtf", IO.File.ReadAllText(rtf))
         Assert.Contains("mer", IO.File.ReadAllText(rtf))
         Assert.Equal("{\b hej}", IO.File.ReadAllText(txt))
+
+        ' Cancelling Open keeps the edits instead of reading the last file again.
+        Form.rtbText.Text = "redigerad"
+        Answering(AddressOf Form.btnOpen.PerformClick, DialogResult.Cancel)
+        Assert.Equal("redigerad", Form.rtbText.Text)
     End Sub
 
     <Fact>
@@ -82,30 +90,49 @@ Public Class NotepadTests
         ' Save must not ask again: a dialog, if shown, would save to the other path.
         Form.rtbText.Text = "andrad"
         Form.SFD.FileName = Path.Combine(Folder, "other.txt")
-        Answering(DialogResult.OK, AddressOf Form.btnSave.PerformClick)
+        Answering(AddressOf Form.btnSave.PerformClick, DialogResult.OK)
         Assert.Equal("andrad", IO.File.ReadAllText(txt).TrimEnd())
         Assert.False(IO.File.Exists(Form.SFD.FileName))
+
+        ' Cancelling Save As writes nothing, even with the last name still in the dialog.
+        Form.rtbText.Text = "avbruten"
+        Form.SFD.FileName = txt
+        Answering(AddressOf Form.mnusaveas.PerformClick, DialogResult.Cancel)
+        Assert.Equal("andrad", IO.File.ReadAllText(txt).TrimEnd())
     End Sub
 
     <Fact>
     Public Sub NewAsksOnlyWhenTextIsUnsaved()
         Dim file = SaveAsTo("e.txt", "sparad")
-        Answering(DialogResult.Cancel, AddressOf Form.mnuNew.PerformClick)
-        Assert.Equal("", Form.rtbText.Text)
-
         Form.rtbText.Text = "osparad"
-        Answering(DialogResult.Cancel, AddressOf Form.mnuNew.PerformClick)
+        Answering(AddressOf Form.mnuNew.PerformClick, DialogResult.Cancel)
         Assert.Equal("osparad", Form.rtbText.Text)
 
         ' Yes saves to the remembered path before clearing; No only clears.
-        Answering(DialogResult.Yes, AddressOf Form.mnuNew.PerformClick)
+        Answering(AddressOf Form.mnuNew.PerformClick, DialogResult.Yes)
         Assert.Equal("", Form.rtbText.Text)
         Assert.Equal("osparad", IO.File.ReadAllText(file).TrimEnd())
 
         Form.rtbText.Text = "kastad"
-        Answering(DialogResult.No, AddressOf Form.mnuNew.PerformClick)
+        Answering(AddressOf Form.mnuNew.PerformClick, DialogResult.No)
         Assert.Equal("", Form.rtbText.Text)
         Assert.Equal("osparad", IO.File.ReadAllText(file).TrimEnd())
+
+        ' The new text has no file: Save asks for one and leaves the earlier file alone.
+        Form.rtbText.Text = "ny"
+        Form.SFD.FileName = Path.Combine(Folder, "f.txt")
+        Answering(AddressOf Form.btnSave.PerformClick, DialogResult.OK)
+        Assert.Equal("ny", IO.File.ReadAllText(Form.SFD.FileName).TrimEnd())
+        Assert.Equal("osparad", IO.File.ReadAllText(file).TrimEnd())
+
+        ' Saved text is cleared without a prompt, which Cancel would have answered.
+        Answering(AddressOf Form.mnuNew.PerformClick, DialogResult.Cancel)
+        Assert.Equal("", Form.rtbText.Text)
+
+        ' Yes on unnamed text opens Save As; cancelling it keeps the text.
+        Form.rtbText.Text = "osparad igen"
+        Answering(AddressOf Form.mnuNew.PerformClick, DialogResult.Yes, DialogResult.Cancel)
+        Assert.Equal("osparad igen", Form.rtbText.Text)
     End Sub
 
     <Fact>
