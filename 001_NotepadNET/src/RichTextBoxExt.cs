@@ -395,6 +395,7 @@ namespace Notepad.NET
             TextRange documentTextRange = new TextRange(richTextBox.Document.ContentStart, richTextBox.Document.ContentEnd);
             MemoryStream stream = new MemoryStream();
             documentTextRange.Save(stream, DataFormats.Xaml);
+            stream.Seek(0, SeekOrigin.Begin);
             FlowDocument flowDoc = new FlowDocument();
             TextRange range = new TextRange(flowDoc.ContentStart, flowDoc.ContentEnd);
             range.Load(stream, DataFormats.Xaml);
@@ -462,6 +463,7 @@ namespace Notepad.NET
             TextRange documentTextRange = new TextRange(rtb.Document.ContentStart, rtb.Document.ContentEnd);
             MemoryStream stream = new MemoryStream();
             documentTextRange.Save(stream, DataFormats.Xaml);
+            stream.Seek(0, SeekOrigin.Begin);
             FlowDocument flowDoc = new FlowDocument();
             TextRange range = new TextRange(flowDoc.ContentStart, flowDoc.ContentEnd);
             range.Load(stream, DataFormats.Xaml);
@@ -492,10 +494,12 @@ namespace Notepad.NET
         {
             richTextBox.Document.Blocks.Clear();
             // FileMode.Open throws if the file does not exist.
-            FileStream fs = new FileStream(filename, FileMode.Open);
-            new TextRange(richTextBox.Document.ContentStart, richTextBox.Document.ContentEnd).Load(fs, DataFormats.Rtf);
-            fs.Close();
-            fs.Dispose();
+            using (FileStream fs = new FileStream(filename, FileMode.Open))
+            {
+                new TextRange(richTextBox.Document.ContentStart, richTextBox.Document.ContentEnd).Load(fs, DataFormats.Rtf);
+                fs.Close();
+                fs.Dispose();
+            }
         }
 
         /// <summary>
