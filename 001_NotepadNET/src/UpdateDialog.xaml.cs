@@ -62,6 +62,10 @@ namespace Notepad.NET
                 // The flag must be set before Close; otherwise the Closing handler cancels the
                 // close.
                 update_finished = true;
+                if (e4.Error != null)
+                {
+                    MessageBox.Show("The update failed: " + e4.Error.Message);
+                }
                 this.Close();
             };
 
