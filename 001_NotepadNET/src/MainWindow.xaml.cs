@@ -92,9 +92,8 @@ namespace Notepad.NET
                     break;
             }
 
-            // Jump lists are only set up when the OS version is 6.1 or later by this test. Note
-            // that this checks Major and Minor separately.
-            if (Environment.OSVersion.Version.Major >= 6 && Environment.OSVersion.Version.Minor >= 1)
+            // Jump lists are only set up when the OS version is 6.1 or later.
+            if (Environment.OSVersion.Version >= new Version(6, 1))
             {
                 // Setup JumpLists
                 try
@@ -103,7 +102,7 @@ namespace Notepad.NET
                     JumpTask jt = new JumpTask();
                     jt.Title = "New Window";
                     // The task launches this same assembly, which gives a new window.
-                    jt.ApplicationPath = System.Windows.Application.ResourceAssembly.CodeBase;
+                    jt.ApplicationPath = System.Windows.Application.ResourceAssembly.Location;
                     jumpList.JumpItems.Add(jt);
                     jumpList.Apply();
                 }
@@ -308,9 +307,9 @@ namespace Notepad.NET
 
         public void OpenFile(string file)
         {
-            // The format is chosen only by a case-sensitive ".rtf" suffix. Every other name,
-            // including ".RTF", loads as plain text.
-            if (file.EndsWith(".rtf"))
+            // The format is chosen only by a ".rtf" suffix, in any case. Every other name loads as
+            // plain text.
+            if (file.EndsWith(".rtf", StringComparison.OrdinalIgnoreCase))
             {
                 CurrentFormat = GlobalFileFormat.RTF;
                 RichTextBoxExt.LoadRTFFile(richTextBox1, file);
@@ -342,7 +341,7 @@ namespace Notepad.NET
             {
                 if (d.FileName != "")
                 {
-                    if (d.FileName.EndsWith(".rtf"))
+                    if (d.FileName.EndsWith(".rtf", StringComparison.OrdinalIgnoreCase))
                     {
                         CurrentFormat = GlobalFileFormat.RTF;
                         FileStream fs = new FileStream(d.FileName, FileMode.Create);
@@ -373,8 +372,8 @@ namespace Notepad.NET
 
         void AppNewBtn_Click(object sender, RoutedEventArgs e)
         {
-            // The confirmation only guards a named file. Whether or not the user answers Yes, the
-            // text is cleared below. No only keeps CurrentFile and the title.
+            // The confirmation only guards a named file. No keeps the text, CurrentFile and the
+            // title.
             if (CurrentFile != "")
             {
                 if (MessageBox.Show("Are you sure you want to start a new file?", "Confirm", MessageBoxButton.YesNo) == MessageBoxResult.Yes)
@@ -388,6 +387,10 @@ namespace Notepad.NET
                     catch (Exception)
                     {
                     }
+                }
+                else
+                {
+                    return;
                 }
             }
 
@@ -426,14 +429,17 @@ namespace Notepad.NET
                         }
                     }
 
-                    // A format of None or Other with no matching plugin falls through here, and
-                    // nothing is written.
+                    // A format of None or Other with no matching plugin is saved through Save As.
                     if (CurrentFormat == GlobalFileFormat.Text)
                     {
                         File.WriteAllText(CurrentFile, RichTextBoxExt.GetText(richTextBox1));
                         FileInfo fi = new FileInfo(CurrentFile);
                         this.Title = fi.Name + " - Notepad.NET";
                         statusLabel.Content = "Saved " + fi.Name + " to " + fi.DirectoryName;
+                    }
+                    else
+                    {
+                        SaveAsCommonBtn_Click(null, e);
                     }
                 }
 
@@ -469,7 +475,11 @@ namespace Notepad.NET
 
         void FontNameBox_SelectionChanged(object sender, SelectionChangedEventArgs e)
         {
-            richTextBox1.FontFamily = (FontFamily)e.AddedItems[0];
+            // A typed name that is not in the list clears the selection and adds no item.
+            if (e.AddedItems.Count > 0)
+            {
+                richTextBox1.FontFamily = (FontFamily)e.AddedItems[0];
+            }
         }
 
         void BoldBtn_Click(object sender, RoutedEventArgs e)
@@ -577,11 +587,16 @@ namespace Notepad.NET
                 {
                     foreach (FileFilterPlugin p in PluginSystem.FilterPlugins)
                     {
-                        // Unlike the other open paths, an exception from a filter here is not
-                        // caught and propagates out of the click handler.
-                        if (!p.ProcessFile(d.FileName))
+                        try
                         {
-                            return;
+                            if (!p.ProcessFile(d.FileName))
+                            {
+                                return;
+                            }
+                        }
+                        catch (Exception ex)
+                        {
+                            MessageBox.Show(ex.ToString() + ": " + ex.Message, "Error from " + p.Name);
                         }
                     }
 
@@ -616,9 +631,8 @@ namespace Notepad.NET
                 }
                 string currentRecents = File.ReadAllText(RecentFilesFile);
 
-                // This is a substring test on the whole file, so a path contained in a longer
-                // listed path counts as already present.
-                if (!currentRecents.Contains(file))
+                // A path counts as present only when a whole line of the list equals it.
+                if (!currentRecents.Split(new String[] { Environment.NewLine }, StringSplitOptions.None).Contains(file))
                 {
                     currentRecents += file + Environment.NewLine;
                     // The text always ends in a newline, so Split yields one trailing empty entry.
@@ -627,8 +641,8 @@ namespace Notepad.NET
                     string[] arrLines = currentRecents.Split(new String[] { Environment.NewLine }, StringSplitOptions.None);
                     if (arrLines.Length > 6)
                     {
-                        // Replace removes every occurrence of the first line. This matches the
-                        // substring check above, since duplicates of it are not added.
+                        // Replace removes every occurrence of the first line, which the check above
+                        // lists only once.
                         currentRecents = currentRecents.Replace(arrLines[0] + Environment.NewLine, "");
                     }
 
@@ -882,9 +896,16 @@ namespace Notepad.NET
 
                                       foreach (FileFilterPlugin p in PluginSystem.FilterPlugins)
                                       {
-                                          if (!p.ProcessFile(d.FileName))
+                                          try
                                           {
-                                              return;
+                                              if (!p.ProcessFile(d.FileName))
+                                              {
+                                                  return;
+                                              }
+                                          }
+                                          catch (Exception ex)
+                                          {
+                                              MessageBox.Show(ex.ToString() + ": " + ex.Message, "Error from " + p.Name);
                                           }
                                       }
 
@@ -958,9 +979,16 @@ namespace Notepad.NET
 
                                       foreach (FileFilterPlugin p in PluginSystem.FilterPlugins)
                                       {
-                                          if (!p.ProcessFile(d.FileName))
+                                          try
                                           {
-                                              return;
+                                              if (!p.ProcessFile(d.FileName))
+                                              {
+                                                  return;
+                                              }
+                                          }
+                                          catch (Exception ex)
+                                          {
+                                              MessageBox.Show(ex.ToString() + ": " + ex.Message, "Error from " + p.Name);
                                           }
                                       }
 
@@ -1022,6 +1050,9 @@ namespace Notepad.NET
               RichTextBoxExt.ClearText(richTextBox1);
           }, DispatcherPriority.Background);
 
+            statusPBar.Value = 0;
+            statusPBar.Visibility = Visibility.Hidden;
+
             if (App.CommandlineArgs != null && App.CommandlineArgs.Length > 0)
             {
                 // The first arg is the file
@@ -1030,9 +1061,9 @@ namespace Notepad.NET
                 {
                     FileInfo fi = new FileInfo(file);
                     this.CurrentFile = file;
-                    // The extension match is case-sensitive. Any other extension goes to import
+                    // The extension match ignores case. Any other extension goes to import
                     // plugins, and if none can import it the file name is reset.
-                    switch (fi.Extension)
+                    switch (fi.Extension.ToLowerInvariant())
                     {
                         case ".txt":
                             CurrentFormat = GlobalFileFormat.Text;
@@ -1083,13 +1114,11 @@ namespace Notepad.NET
                             break;
                     }
                 }
-                catch (Exception)
+                catch (Exception ex)
                 {
+                    CurrentFile = "";
+                    MessageBox.Show("Could not open " + file + ": " + ex.Message);
                 }
-
-                // The progress bar is only reset and hidden when a file argument was given.
-                statusPBar.Value = 0;
-                statusPBar.Visibility = Visibility.Hidden;
             }
         }
 
