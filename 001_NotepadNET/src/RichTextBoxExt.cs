@@ -498,7 +498,6 @@ namespace Notepad.NET
             {
                 new TextRange(richTextBox.Document.ContentStart, richTextBox.Document.ContentEnd).Load(fs, DataFormats.Rtf);
                 fs.Close();
-                fs.Dispose();
             }
         }
 
