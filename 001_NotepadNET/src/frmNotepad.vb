@@ -37,11 +37,11 @@ Public Class frmNotepad
         If OpenFileHasAPath = False Then
             SaveAs()
         Else
-            Dim Sparf As Object, MaxVarden As String
+            Dim Parts As Object, Extension As String
             ' The format comes from the text after the last dot, so "a.b.rtf" gives "rtf".
-            Sparf = Split(OpenFilesPath, ".")
-            MaxVarden = Sparf(UBound(Sparf))
-            If MaxVarden = "rtf" Then
+            Parts = Split(OpenFilesPath, ".")
+            Extension = Parts(UBound(Parts))
+            If Extension = "rtf" Then
                 'Vet att känslig bokstäverna är versaler eller gemener i form av datatypen string
                 rtbText.SaveFile(OpenFilesPath)
                 TextIsChanged = False
@@ -55,23 +55,20 @@ Public Class frmNotepad
     End Function
 
     Public Function Ny()
-        Dim JaNejAvbryt As Boolean
-        Dim Ja As String
-        JaNejAvbryt = True
+        Dim Answer As MsgBoxResult
 
         ' With no unsaved changes the text is cleared without a prompt.
-        If TextIsChanged = JaNejAvbryt Then
-            Ja = CStr(MsgBox("Din fil är inte sparad, vill du spara den nu?", MsgBoxStyle.YesNoCancel Or MsgBoxStyle.Question))
-            ' MsgBox returns 6 for Yes, 7 for No and 2 for Cancel. Cancel leaves the text
-            ' untouched.
-            If Ja = 6 Then
+        If TextIsChanged Then
+            Answer = MsgBox("Din fil är inte sparad, vill du spara den nu?", MsgBoxStyle.YesNoCancel Or MsgBoxStyle.Question)
+            ' Cancel leaves the text untouched.
+            If Answer = MsgBoxResult.Yes Then
                 If OpenFileHasAPath = False Then
                     SaveAs()
                 Else
-                    Dim Sparf As Object, MaxVarden As String
-                    Sparf = Split(OpenFilesPath, ".")
-                    MaxVarden = Sparf(UBound(Sparf))
-                    If MaxVarden = "rtf" Then
+                    Dim Parts As Object, Extension As String
+                    Parts = Split(OpenFilesPath, ".")
+                    Extension = Parts(UBound(Parts))
+                    If Extension = "rtf" Then
                         'Vet att känslig bokstäverna är versaler eller gemener i form av datatypen string
                         rtbText.SaveFile(OpenFilesPath)
                         TextIsChanged = False
@@ -86,10 +83,10 @@ Public Class frmNotepad
                     rtbText.Text = ""
                     OpenFileHasAPath = False
                 End If
-            ElseIf Ja = 7 Then
+            ElseIf Answer = MsgBoxResult.No Then
                 rtbText.Text = ""
                 OpenFileHasAPath = False
-            ElseIf Ja = 2 Then
+            ElseIf Answer = MsgBoxResult.Cancel Then
             End If
         Else
             rtbText.Text = ""
@@ -98,13 +95,13 @@ Public Class frmNotepad
     End Function
 
     Public Function SaveAs()
-        Dim FilSom As String
+        Dim Extension As String
         If SFD.ShowDialog() <> DialogResult.OK OrElse SFD.FileName = "" Then
         Else
-            Dim sp As Object
-            sp = Split(SFD.FileName, ".")
-            FilSom = CStr(sp(UBound(sp)))
-            If FilSom = "rtf" Then
+            Dim Parts As Object
+            Parts = Split(SFD.FileName, ".")
+            Extension = Parts(UBound(Parts))
+            If Extension = "rtf" Then
                 rtbText.SaveFile(SFD.FileName, RichTextBoxStreamType.RichText)
                 ' Storing the path makes later Save calls overwrite this file, using the same
                 ' extension rule.
@@ -121,13 +118,13 @@ Public Class frmNotepad
     End Function
 
     Public Function Open()
-        Dim FilSom As String
+        Dim Extension As String
         If OFD.ShowDialog() <> DialogResult.OK OrElse OFD.FileName = "" Then
         Else
-            Dim sp As Object
-            sp = Split(OFD.FileName, ".")
-            FilSom = CStr(sp(UBound(sp)))
-            If FilSom = "rtf" Then
+            Dim Parts As Object
+            Parts = Split(OFD.FileName, ".")
+            Extension = Parts(UBound(Parts))
+            If Extension = "rtf" Then
                 rtbText.LoadFile(OFD.FileName, RichTextBoxStreamType.RichText)
                 ' Save writes back to the opened file, choosing the format by the same extension
                 ' rule.
@@ -182,11 +179,11 @@ Public Class frmNotepad
 
     Private Sub mnuOm_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuOm.Click
         ' A new about window is made on every click, since its close button only hides it.
-        Dim Reach As New frmOm
-        Reach.Show()
+        Dim AboutForm As New frmOm
+        AboutForm.Show()
     End Sub
 
-    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOpen.Click
+    Private Sub btnOpen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOpen.Click
         Open()
     End Sub
 
