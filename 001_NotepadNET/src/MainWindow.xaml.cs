@@ -25,7 +25,7 @@ namespace Notepad.NET
     public partial class MainWindow : RibbonWindow
     {
         public string CurrentFile = "";
-        public Brush default_b;
+        public Brush defaultSelectionBrush;
         public JumpList jumpList;
         string RecentFilesFile = @"\recent.txt";
         public GlobalFileFormat CurrentFormat;
@@ -37,13 +37,12 @@ namespace Notepad.NET
             InitializeComponent();
         }
 
-        public void InitalizeNotepad()
+        public void InitializeNotepad()
         {
             // The CodeBase URI has its scheme stripped to give a local path for locating
             // recent.txt. This assumes the assembly was loaded from a local file URI.
             FileInfo programLocation = new FileInfo( System.Windows.Application.ResourceAssembly.CodeBase.Replace("file:///", ""));
-            string recentfilesloc = programLocation.DirectoryName;
-            RecentFilesFile = recentfilesloc + @"\recent.txt"; // We will try to store the recent task stuff with the application
+            RecentFilesFile = programLocation.DirectoryName + @"\recent.txt"; // We will try to store the recent task stuff with the application
 
             try
             {
@@ -55,7 +54,7 @@ namespace Notepad.NET
             }
 
             this.Closing += new System.ComponentModel.CancelEventHandler(MainWindow_Closing);
-            default_b = richTextBox1.SelectionBrush;
+            defaultSelectionBrush = richTextBox1.SelectionBrush;
             // A LineHeight of 1 device-independent pixel on the document.
             richTextBox1.Document.LineHeight = 1;
             richTextBox1.SelectionChanged += new RoutedEventHandler(richTextBox1_SelectionChanged);
@@ -69,7 +68,7 @@ namespace Notepad.NET
             // receives its selection-settled callbacks.
             RichTextBoxExt.Init(richTextBox1, this);
             RichTextBoxExt.SelectionChangedEnded += new RichTextBoxExt.SelectionChangedEndedHandler(RichTextBoxExt_SelectionChangedEnded);
-            PluginSystem.InitalizePlugins();
+            PluginSystem.InitializePlugins();
             UndoBtn.IsEnabled = richTextBox1.CanUndo;
             RedoBtn.IsEnabled = richTextBox1.CanRedo;
             TextAlignment ta = (TextAlignment)richTextBox1.Selection.GetPropertyValue(Block.TextAlignmentProperty);
@@ -117,7 +116,7 @@ namespace Notepad.NET
         {
             try
             {
-                richTextBox1.SelectionBrush = default_b; // We may need this to be reset after some stuff
+                richTextBox1.SelectionBrush = defaultSelectionBrush; // We may need this to be reset after some stuff
                 try
                 {
                     // Member the current font size
@@ -131,17 +130,17 @@ namespace Notepad.NET
                         // A mixed selection returns DependencyProperty.UnsetValue rather than a
                         // double. The cast then throws, and the empty catch leaves the box
                         // unchanged.
-                        object fs = richTextBox1.Selection.GetPropertyValue(TextElement.FontSizeProperty);
-                        if (!FontSizeBox.Items.Contains(fs))
+                        object fontSize = richTextBox1.Selection.GetPropertyValue(TextElement.FontSizeProperty);
+                        if (!FontSizeBox.Items.Contains(fontSize))
                         {
                             // The size is not in the list yet. Selecting its rounded-down value
                             // first gives an index, and the exact size goes in just after it. For
                             // example, 10.5 selects 10 and is inserted after it, so the list stays
                             // in order.
-                            FontSizeBox.SelectedValue = (double)Math.Floor((double)fs);
-                            FontSizeBox.Items.Insert(FontSizeBox.SelectedIndex + 1, fs);
+                            FontSizeBox.SelectedValue = Math.Floor((double)fontSize);
+                            FontSizeBox.Items.Insert(FontSizeBox.SelectedIndex + 1, fontSize);
                         }
-                        FontSizeBox.SelectedValue = fs;
+                        FontSizeBox.SelectedValue = fontSize;
                     }
                     catch (Exception)
                     {
@@ -178,8 +177,8 @@ namespace Notepad.NET
                     BoldBtn.IsChecked = false;
                 }
 
-                FontStyle fs2 = (FontStyle)richTextBox1.Selection.GetPropertyValue(TextElement.FontStyleProperty);
-                if (fs2 == FontStyles.Italic)
+                FontStyle fontStyle = (FontStyle)richTextBox1.Selection.GetPropertyValue(TextElement.FontStyleProperty);
+                if (fontStyle == FontStyles.Italic)
                 {
                     ItalicBtn.IsChecked = true;
                 }
@@ -622,7 +621,7 @@ namespace Notepad.NET
         {
             try
             {
-                // The list lives beside the executable (see InitalizeNotepad). An empty file is
+                // The list lives beside the executable (see InitializeNotepad). An empty file is
                 // created first so that the read below succeeds. All IO errors are ignored, so a
                 // read-only install folder simply disables the list.
                 if (!File.Exists(RecentFilesFile))
@@ -799,7 +798,7 @@ namespace Notepad.NET
 
         void Window_Loaded(object sender, RoutedEventArgs e)
         {
-            InitalizeNotepad();
+            InitializeNotepad();
 
             // Invoke from the UI thread runs this delegate synchronously, so everything below it
             // (the command-line file) loads after fonts, highlighters, recents and plugins.
@@ -1150,7 +1149,7 @@ namespace Notepad.NET
                         statusLabel.Content = e2.AvailableVersion.ToString() + " is now available.";
                         // Ask to update
                         if (MessageBox.Show("Notepad.NET " + e2.AvailableVersion.ToString() + " is now available. It is recommended that you save your work and update." + Environment.NewLine +
-                                            "The update is " + Math.Round((((double)e2.UpdateSizeBytes / 1024.0) / 1024.0),2) + " mbs." + Environment.NewLine + "Would you like to update?" + Environment.NewLine +
+                                            "The update is " + Math.Round(((e2.UpdateSizeBytes / 1024.0) / 1024.0),2) + " mbs." + Environment.NewLine + "Would you like to update?" + Environment.NewLine +
                                             "Note: If you have not saved your work, press No and save it and then run the update check again.", "Update to " + e2.AvailableVersion.ToString(), MessageBoxButton.YesNo,MessageBoxImage.Question) == MessageBoxResult.Yes)
                         {
                             // The button stays disabled after an accepted update, which prevents a

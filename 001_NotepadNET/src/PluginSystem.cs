@@ -18,7 +18,7 @@ namespace Notepad.NET
         public static List<FileImportExportPlugin> ImportExportPlugins = new List<FileImportExportPlugin>();
         public static List<IServicePlugin> ServicePlugins = new List<IServicePlugin>();
 
-        public static void InitalizePlugins()
+        public static void InitializePlugins()
         {
             string folder = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Plugins");
             if (!Directory.Exists(folder)) return;

@@ -332,19 +332,16 @@ namespace Notepad.NET
             {
                 rtb.Selection.Select(start, end);//selct out text range between selected indecies
             }
-            var range = new TextRange(start, end);
-
-            var d = range.Text;
-            return range;//get the text range
+            return new TextRange(start, end);//get the text range
         }
             
         public static int ColumnNumber(this System.Windows.Controls.RichTextBox rtb)
         {
             TextPointer cp = rtb.CaretPosition;
-            var y = rtb.CaretPosition.GetLineStartPosition(0);
+            var lineStart = rtb.CaretPosition.GetLineStartPosition(0);
             // The offset to the line start includes one extra position, hence the subtraction; the
             // result is clamped at 0.
-            int ret = Math.Max(y.GetOffsetToPosition(cp) - 1, 0);
+            int ret = Math.Max(lineStart.GetOffsetToPosition(cp) - 1, 0);
             _col = ret;
             return ret;
         }

@@ -22,7 +22,7 @@ namespace Notepad
         public int Add(item value)
         {
             // Returns the zero-based index at which the value was inserted.
-            return (List.Add((object)value));
+            return (List.Add(value));
         }
     }
 }

@@ -31,18 +31,18 @@ namespace Notepad.NET.Windows
             fields["api_paste_code"] = rtb.GetText();
 
             button1.IsEnabled = false;
-            textBox2.Text = "Uploading...";
+            textBox1.Text = "Uploading...";
             try
             {
                 using (WebClient client = new WebClient())
                 {
                     byte[] answer = await client.UploadValuesTaskAsync(ConfigurationManager.AppSettings["PastebinApiUrl"], fields);
-                    textBox2.Text = Encoding.UTF8.GetString(answer);
+                    textBox1.Text = Encoding.UTF8.GetString(answer);
                 }
             }
             catch (WebException ex)
             {
-                textBox2.Text = ex.Message;
+                textBox1.Text = ex.Message;
             }
             button1.IsEnabled = true;
         }
